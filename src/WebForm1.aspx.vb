@@ -20,6 +20,7 @@ Public Class WebForm1
 
     'This call is required by the Web Form Designer.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        Dim configurationAppSettings As System.Configuration.AppSettingsReader = New System.Configuration.AppSettingsReader
         Me.cmdRooms = New System.Data.SqlClient.SqlCommand
         Me.conRooms = New System.Data.SqlClient.SqlConnection
         Me.daRooms = New System.Data.SqlClient.SqlDataAdapter
@@ -37,8 +38,7 @@ Public Class WebForm1
         '
         'conRooms
         '
-        Me.conRooms.ConnectionString = "workstation id=dbhost.example;packet size=4096;integrated security=SSPI;data source=" & _
-        "dbhost.example;persist security info=False;initial catalog=Cottages"
+        Me.conRooms.ConnectionString = CType(configurationAppSettings.GetValue("conRooms.ConnectionString", GetType(System.String)), String)
         '
         'daRooms
         '
