@@ -125,13 +125,16 @@ Public Class WebForm1
             ' The connection must be open before ExecuteReader, and the reader must stay open
             ' until DataBind has read every row; close it only after binding.
             conRooms.Open() ' open the database connection
-            Dim rdrRooms As SqlDataReader
-            rdrRooms = cmdRooms.ExecuteReader
-            ddlRooms.DataSource = rdrRooms
-            ddlRooms.DataTextField = "Room"
-            ddlRooms.DataBind() ' make sure that we bind the data to the dropdown list
-            rdrRooms.Close()
-            conRooms.Close() ' and then close the connection so it doesn't hang out
+            Try
+                Dim rdrRooms As SqlDataReader
+                rdrRooms = cmdRooms.ExecuteReader
+                ddlRooms.DataSource = rdrRooms
+                ddlRooms.DataTextField = "Room"
+                ddlRooms.DataBind() ' make sure that we bind the data to the dropdown list
+                rdrRooms.Close()
+            Finally
+                conRooms.Close() ' and then close the connection so it doesn't hang out
+            End Try
         End If
     End Sub
 
