@@ -1,7 +1,7 @@
 ' Starts the site as the README's start command does, once for the tests, and stops it after them.
 Public Class Site
     Implements IDisposable
-    Public ReadOnly Client As New HttpClient With {.BaseAddress = New Uri("http://127.0.0.1:8080/"), .Timeout = TimeSpan.FromMinutes(2)}
+    Public ReadOnly Client As New HttpClient With {.BaseAddress = New Uri("http://127.0.0.1:8080/")}
     ReadOnly Server As Process
 
     Public Sub New()
